@@ -13,6 +13,7 @@ Public Class Main
     Dim oldState As New List(Of MenuItem)
     Dim oldOSList As New List(Of MenuItem)
     Dim tsk As New ClosingDialog
+    Private AppPath As String = Application.StartupPath
     Private Sub Main_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         Me.Icon = My.Resources.sf_logo
         NotifyIcon = New NotifyIcon
