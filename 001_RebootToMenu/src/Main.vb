@@ -132,9 +132,9 @@ Public Class Main
         If mnu.Tag = "{9dea862c-5cdd-4e70-acc1-f32b344d4795}" Then
             mnu.Checked = False
         End If
-        ' A missing "On-select" value reads as False, so by default selecting a system does not
+        ' A missing "On-Select" value reads as False, so by default selecting a system does not
         ' reboot.
-        If CBool(My.Computer.Registry.GetValue(regkey, "On-select", False)) AndAlso Not mnu.Tag = "{9dea862c-5cdd-4e70-acc1-f32b344d4795}" Then
+        If CBool(My.Computer.Registry.GetValue(regkey, "On-Select", False)) AndAlso Not mnu.Tag = "{9dea862c-5cdd-4e70-acc1-f32b344d4795}" Then
             Try
                 n.RebootSystem()
             Catch ex As Exception
