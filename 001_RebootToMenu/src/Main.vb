@@ -13,7 +13,7 @@ Public Class Main
     Dim oldState As New List(Of MenuItem)
     Dim oldOSList As New List(Of MenuItem)
     Dim tsk As New ClosingDialog
-    Private AppPath As String = Application.StartupPath
+    Friend AppPath As String = Application.StartupPath
     Private Sub Main_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         Me.Icon = My.Resources.sf_logo
         NotifyIcon = New NotifyIcon
@@ -316,7 +316,9 @@ Public Class Main
                 If tsk.ShowDialog(Me) = Windows.Forms.DialogResult.Cancel Then
                     Exit Sub
                 ElseIf tsk.chkNoConfirm.Checked Then
-                    key.SetValue("nc", True)
+                    ' Opened again: the dialog closed its own handle on this key, which under Mono
+                    ' also ends this one.
+                    Registry.CurrentUser.CreateSubKey("Software\System Functions\Reboot-To").SetValue("nc", True)
                 End If
             End If
             tsk.Dispose()
