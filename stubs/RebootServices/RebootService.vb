@@ -20,7 +20,6 @@ Public Class RebootService
 
     Public Sub Start()
         listener = New TcpListener(IPAddress.Loopback, 8091)
-        listener.Server.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)
         listener.Start()
         Dim t As New Thread(AddressOf Serve)
         t.IsBackground = True
