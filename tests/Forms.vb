@@ -21,6 +21,49 @@ Public Module Forms
         Return condition()
     End Function
 
+    ''' <summary>
+    ''' Runs action once condition holds, from the message loop that is running then (a modal
+    ''' dialog's own loop included), so a test can answer the dialogs it opens.
+    ''' </summary>
+    Public Sub OnceTrue(ByVal condition As Func(Of Boolean), ByVal action As Action)
+        Dim timer As New Windows.Forms.Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   If condition() Then
+                                       timer.Dispose()
+                                       action()
+                                   End If
+                               End Sub
+        timer.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Application.Exit leaves a quit message that ends the next message loop. The ended program
+    ''' runs none, so a test that exits takes it with a throwaway dialog.
+    ''' </summary>
+    Public Sub TakeQuitMessage()
+        Using f As New Form
+            OnceTrue(Function() True, Sub() f.Close())
+            f.ShowDialog()
+        End Using
+    End Sub
+
+    Public Function OpenForm(Of T As Form)() As T
+        Return Application.OpenForms.OfType(Of T).FirstOrDefault(Function(f) f.Visible)
+    End Function
+
+    ''' <summary>
+    ''' The next message box: its text goes to answer, and it is closed.
+    ''' </summary>
+    Public Sub WhenMessageBox(ByVal answer As Action(Of String))
+        Dim box As Func(Of Form) = Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType.Name = "MessageBoxForm" AndAlso f.Visible)
+        OnceTrue(Function() box() IsNot Nothing,
+                 Sub()
+                     Dim f As Form = box()
+                     answer(CStr(f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
+                     f.Close()
+                 End Sub)
+    End Sub
+
     Public ReadOnly Property Log As String
         Get
             SyncLock output
@@ -47,7 +90,10 @@ Public Module Forms
         service = Nothing
     End Sub
 
+    Public Const RebootToKey As String = "HKEY_CURRENT_USER\SOFTWARE\System Functions\Reboot-To"
+    Public Const RunKey As String = "HKEY_CURRENT_USER\SOFTWARE\Microsoft\Windows\CurrentVersion\Run"
+
     Public Sub SetRegistryValue(ByVal name As String, ByVal value As Object)
-        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\System Functions\Reboot-To", name, value)
+        My.Computer.Registry.SetValue(RebootToKey, name, value)
     End Sub
 End Module

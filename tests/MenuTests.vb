@@ -13,12 +13,15 @@ Public Class MenuTests
     Public Sub New()
         StartService()
         SetRegistryValue("On-Select", False)
+        SetRegistryValue("nc", False)
         main = Reboot_To_Menu.My.MyProject.Forms.Main
         main.Show()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         SetRegistryValue("On-Select", False)
+        SetRegistryValue("nc", False)
+        My.Computer.Registry.SetValue(RunKey, "Reboot-To", "")
         main.NotifyIcon.Dispose()
         main.Dispose()
     End Sub
@@ -41,7 +44,7 @@ Public Class MenuTests
     Public Sub StartListsTheServicesEntriesThenTheVersionLabel()
         Assert.Equal({"Windows Boot Manager", "Windows", "Windows (Testing)", "-", "Reboot-To 2.0 Update 3"}, Systems.Select(Function(m) m.Text))
         Assert.False(Systems()(4).Enabled)
-        Assert.Contains("command: collect", Log)
+        Assert.True(Log.Contains("command: collect"), "LOG[" & Log & "]")
     End Sub
 
     <Fact>
@@ -69,7 +72,7 @@ Public Class MenuTests
     <Fact>
     Public Sub RebootNowSendsRbt()
         Item("Reboot Now").PerformClick()
-        Assert.True(WaitFor(Function() Log.Contains("command: rbt" & Environment.NewLine & "reboot requested into Windows {")), Log)
+        Assert.True(WaitFor(Function() Log.Contains("command: rbt" & Environment.NewLine & "reboot requested into Windows {")), "LOG[" & Log & "]")
     End Sub
 
     <Fact>
@@ -93,5 +96,126 @@ Public Class MenuTests
         Assert.True(Item("About").Enabled)
         Assert.True(Systems()(2).Checked)
         Assert.False(Systems()(1).Checked)
+    End Sub
+
+    <Fact>
+    Public Sub OptionsSavesBothChoicesAndShowsThemWhenOpenedAgain()
+        Dim enabledWhileOpen As Boolean = True
+        Dim shownAgain As String = ""
+        OnceTrue(Function() OpenForm(Of Reboot_To_Menu.Options)() IsNot Nothing,
+                 Sub()
+                     Dim o As Reboot_To_Menu.Options = OpenForm(Of Reboot_To_Menu.Options)()
+                     enabledWhileOpen = Item("Options").Enabled
+                     o.chkOnSelect.Checked = True
+                     o.chkStartup.Checked = True
+                     o.OK_Button.PerformClick()
+                 End Sub)
+        Item("Options").PerformClick()
+        Assert.False(enabledWhileOpen)
+        Assert.True(Item("Options").Enabled)
+        Assert.Equal("True", My.Computer.Registry.GetValue(RebootToKey, "On-Select", Nothing))
+        Assert.Equal("""" & Application.ExecutablePath & """", My.Computer.Registry.GetValue(RunKey, "Reboot-To", Nothing))
+
+        OnceTrue(Function() OpenForm(Of Reboot_To_Menu.Options)() IsNot Nothing,
+                 Sub()
+                     Dim o As Reboot_To_Menu.Options = OpenForm(Of Reboot_To_Menu.Options)()
+                     shownAgain = o.chkOnSelect.Checked & " " & o.chkStartup.Checked
+                     o.chkOnSelect.Checked = False
+                     o.chkStartup.Checked = False
+                     o.Cancel_Button.PerformClick()
+                 End Sub)
+        Item("Options").PerformClick()
+        Assert.Equal("True True", shownAgain)
+        Assert.Equal("False", My.Computer.Registry.GetValue(RebootToKey, "On-Select", Nothing))
+        Assert.Null(My.Computer.Registry.GetValue(RunKey, "Reboot-To", Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub AboutShowsNameAndVersionModally()
+        Dim enabledWhileOpen As Boolean = True
+        Dim text As String = ""
+        OnceTrue(Function() OpenForm(Of Reboot_To_Menu.SysFunctions)() IsNot Nothing,
+                 Sub()
+                     Dim a As Reboot_To_Menu.SysFunctions = OpenForm(Of Reboot_To_Menu.SysFunctions)()
+                     enabledWhileOpen = Item("About").Enabled
+                     text = a.lblName.Text & " " & a.lblVersion.Text
+                     a.OK_Button.PerformClick()
+                 End Sub)
+        Item("About").PerformClick()
+        Assert.False(enabledWhileOpen)
+        Assert.Equal("Reboot-To Version " & GetType(Reboot_To_Menu.Main).Assembly.GetName.Version.ToString, text)
+        Assert.True(Item("About").Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub OpenManagerKeepsTheItemDisabledUntilTheManagerExits()
+        Dim enabledWhileRunning As Boolean = True
+        main.AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c)
+        Dim running As Func(Of Boolean) = Function()
+                                              Using p As Process = Process.Start("pgrep", "-f ""Reboot-To Manager.exe""")
+                                                  p.WaitForExit()
+                                                  Return p.ExitCode = 0
+                                              End Using
+                                          End Function
+        OnceTrue(running,
+                 Sub()
+                     enabledWhileRunning = Item("Open Manager").Enabled
+                     Process.Start("pkill", "-f ""Reboot-To Manager.exe""").WaitForExit()
+                 End Sub)
+        Item("Open Manager").PerformClick()
+        Assert.False(enabledWhileRunning)
+        Assert.True(Item("Open Manager").Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub OpenManagerWithoutTheManagerSaysSo()
+        Dim message As String = ""
+        main.AppPath = Path.GetTempPath.TrimEnd("/"c)
+        WhenMessageBox(Sub(text) message = text)
+        Item("Open Manager").PerformClick()
+        Assert.StartsWith("Unable to start the manager application.", message)
+        Assert.True(Item("Open Manager").Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub ExitCancelledKeepsTheProgramAndASecondExitOnlyBringsTheDialogForward()
+        Dim dialogs As Integer
+        OnceTrue(Function() OpenForm(Of Reboot_To_Menu.ClosingDialog)() IsNot Nothing,
+                 Sub()
+                     Item("Exit").PerformClick()
+                     dialogs = Application.OpenForms.OfType(Of Reboot_To_Menu.ClosingDialog).Count
+                     OpenForm(Of Reboot_To_Menu.ClosingDialog)().Cancel_Button.PerformClick()
+                 End Sub)
+        Item("Exit").PerformClick()
+        Assert.Equal(1, dialogs)
+        Assert.False(main.IsDisposed)
+        Assert.True(main.NotifyIcon.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub ExitWithDoNotShowAgainEndsAndLaterExitsDoNotAsk()
+        OnceTrue(Function() OpenForm(Of Reboot_To_Menu.ClosingDialog)() IsNot Nothing,
+                 Sub()
+                     Dim d As Reboot_To_Menu.ClosingDialog = OpenForm(Of Reboot_To_Menu.ClosingDialog)()
+                     d.chkNoConfirm.Checked = True
+                     d.Close_Button.PerformClick()
+                 End Sub)
+        Item("Exit").PerformClick()
+        TakeQuitMessage()
+        Assert.True(main.IsDisposed)
+        Assert.Equal("True", My.Computer.Registry.GetValue(RebootToKey, "nc", Nothing))
+
+        Dim asked As Boolean = False
+        Dim again As Reboot_To_Menu.Main = Reboot_To_Menu.My.MyProject.Forms.Main
+        again.Show()
+        OnceTrue(Function() OpenForm(Of Reboot_To_Menu.ClosingDialog)() IsNot Nothing,
+                 Sub()
+                     asked = True
+                     OpenForm(Of Reboot_To_Menu.ClosingDialog)().Cancel_Button.PerformClick()
+                 End Sub)
+        again.NotifyIcon.ContextMenu.MenuItems.Cast(Of MenuItem).First(Function(m) m.Text = "Exit").PerformClick()
+        TakeQuitMessage()
+        Assert.False(asked)
+        Assert.True(again.IsDisposed)
     End Sub
 End Class
