@@ -94,7 +94,7 @@ Public Class ErrorDialog
 
     Private Sub Report_Writer_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles Report_Writer.RunWorkerCompleted
         Try
-            Dim url As String = "https://reports.contoso.example/ErrorReports/ReportUploader.php?program=RebootTo"
+            Dim url As String = My.Settings.ReportUrl
             Using client As New Net.WebClient
                 Dim policy As New Net.Cache.RequestCachePolicy(Net.Cache.RequestCacheLevel.NoCacheNoStore)
                 client.CachePolicy = policy

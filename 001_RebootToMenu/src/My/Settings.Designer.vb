@@ -39,6 +39,15 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://reports.contoso.example/ErrorReports/ReportUploader.php?program=RebootTo")>  _
+        Public ReadOnly Property ReportUrl() As String
+            Get
+                Return CType(Me("ReportUrl"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 
