@@ -2,10 +2,19 @@ Imports System.IO
 Imports System.Threading
 
 Module Program
-    Sub Main()
-        Dim service As New RebootService(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "RebootServices.xml"))
-        service.Start()
-        Console.WriteLine("Reboot service stand-in on 127.0.0.1:8091")
+    ''' <summary>
+    ''' Starts the reboot service and the web servers; with the argument "web", the web servers only.
+    ''' </summary>
+    Sub Main(ByVal args() As String)
+        Dim folder As String = AppDomain.CurrentDomain.BaseDirectory
+        If Not args.Contains("web") Then
+            Dim service As New RebootService(Path.Combine(folder, "RebootServices.xml"))
+            service.Start()
+            Console.WriteLine("Reboot service stand-in on 127.0.0.1:8091")
+        End If
+        Dim web As New WebServer(folder)
+        web.Start()
+        Console.WriteLine("Web server stand-in on 127.0.0.1:8092")
         Thread.Sleep(Timeout.Infinite)
     End Sub
 End Module
