@@ -37,14 +37,23 @@ Public Module Forms
     End Sub
 
     ''' <summary>
-    ''' Application.Exit leaves a quit message that ends the next message loop. The ended program
-    ''' runs none, so a test that exits takes it with a throwaway dialog.
+    ''' Ending the program (Application.Exit, or the error dialog's report) leaves quit messages that
+    ''' end the next message loops. The ended program runs none, so after each test they are taken
+    ''' with throwaway dialogs until one stays open.
     ''' </summary>
-    Public Sub TakeQuitMessage()
-        Using f As New Form
-            OnceTrue(Function() True, Sub() f.Close())
-            f.ShowDialog()
-        End Using
+    Public Sub TakeQuitMessages()
+        Dim quits As Boolean = True
+        While quits
+            Using f As New Form, timer As New Windows.Forms.Timer With {.Interval = 50}
+                AddHandler timer.Tick, Sub()
+                                           quits = False
+                                           timer.Stop()
+                                           f.Close()
+                                       End Sub
+                timer.Start()
+                f.ShowDialog()
+            End Using
+        End While
     End Sub
 
     Public Function OpenForm(Of T As Form)() As T
@@ -83,6 +92,17 @@ Public Module Forms
         End SyncLock
         service = New RebootServices.RebootService(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, dataFile))
         service.Start()
+    End Sub
+
+    Private web As RebootServices.WebServer
+
+    ''' <summary>
+    ''' Starts the web servers' stand-in on 8092 once for the test run; reports go beside the tests.
+    ''' </summary>
+    Public Sub StartWeb()
+        If web IsNot Nothing Then Return
+        web = New RebootServices.WebServer(AppDomain.CurrentDomain.BaseDirectory)
+        web.Start()
     End Sub
 
     Public Sub StopService()

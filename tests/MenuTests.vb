@@ -24,6 +24,7 @@ Public Class MenuTests
         My.Computer.Registry.SetValue(RunKey, "Reboot-To", "")
         main.NotifyIcon.Dispose()
         main.Dispose()
+        TakeQuitMessages()
     End Sub
 
     Private Function Item(ByVal text As String) As MenuItem
@@ -152,7 +153,7 @@ Public Class MenuTests
         Dim enabledWhileRunning As Boolean = True
         main.AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c)
         Dim running As Func(Of Boolean) = Function()
-                                              Using p As Process = Process.Start("pgrep", "-f ""Reboot-To Manager.exe""")
+                                              Using p As Process = Process.Start("pkill", "-0 -f ""Reboot-To Manager.exe""")
                                                   p.WaitForExit()
                                                   Return p.ExitCode = 0
                                               End Using
@@ -201,7 +202,6 @@ Public Class MenuTests
                      d.Close_Button.PerformClick()
                  End Sub)
         Item("Exit").PerformClick()
-        TakeQuitMessage()
         Assert.True(main.IsDisposed)
         Assert.Equal("True", My.Computer.Registry.GetValue(RebootToKey, "nc", Nothing))
 
@@ -214,7 +214,6 @@ Public Class MenuTests
                      OpenForm(Of Reboot_To_Menu.ClosingDialog)().Cancel_Button.PerformClick()
                  End Sub)
         again.NotifyIcon.ContextMenu.MenuItems.Cast(Of MenuItem).First(Function(m) m.Text = "Exit").PerformClick()
-        TakeQuitMessage()
         Assert.False(asked)
         Assert.True(again.IsDisposed)
     End Sub
