@@ -29,6 +29,7 @@ Partial Class Main
         Me.lblInfo = New System.Windows.Forms.Label()
         Me.lblExtraInfo = New System.Windows.Forms.Label()
         Me.btnUpdate = New System.Windows.Forms.Button()
+        Me.btnChanges = New System.Windows.Forms.Button()
         Me.pnlMain.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -115,12 +116,24 @@ Partial Class Main
         Me.btnUpdate.Text = "Update"
         Me.btnUpdate.UseVisualStyleBackColor = True
         '
+        'btnChanges
+        '
+        Me.btnChanges.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
+        Me.btnChanges.Location = New System.Drawing.Point(106, 147)
+        Me.btnChanges.Margin = New System.Windows.Forms.Padding(2, 3, 2, 3)
+        Me.btnChanges.Name = "btnChanges"
+        Me.btnChanges.Size = New System.Drawing.Size(90, 23)
+        Me.btnChanges.TabIndex = 6
+        Me.btnChanges.Text = "Changes"
+        Me.btnChanges.UseVisualStyleBackColor = True
+        '
         'Main
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(428, 181)
         Me.Controls.Add(Me.btnUpdate)
+        Me.Controls.Add(Me.btnChanges)
         Me.Controls.Add(Me.pnlMain)
         Me.Controls.Add(Me.btnClose)
         Me.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -141,6 +154,7 @@ Partial Class Main
     Friend WithEvents lblInfo As System.Windows.Forms.Label
     Friend WithEvents lblExtraInfo As System.Windows.Forms.Label
     Friend WithEvents btnUpdate As System.Windows.Forms.Button
+    Friend WithEvents btnChanges As System.Windows.Forms.Button
     Friend WithEvents lblStatus As System.Windows.Forms.Label
 
 End Class

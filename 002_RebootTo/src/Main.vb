@@ -157,7 +157,7 @@ Public Class Main
         End If
     End Sub
 
-    Private Sub btnChanges_Click(sender As Object, e As EventArgs)
+    Private Sub btnChanges_Click(sender As Object, e As EventArgs) Handles btnChanges.Click
         ShowChangeLog(changesLog)
     End Sub
 
