@@ -1,6 +1,8 @@
 ' Stand-in for the web servers that Reboot-To talks to, on 127.0.0.1:8092: the error report
-' uploader (/ErrorReports/ReportUploader.php). A request may come straight or through a proxy,
-' with the whole address in its request line. Reports are saved under ErrorReports beside it.
+' uploader (/ErrorReports/ReportUploader.php) and the update server (/download.php, which answers
+' ?version=SFRT with version.txt and ?file=SFRT with the setup stand-in, Setup.exe). A request may
+' come straight or through a proxy, with the whole address in its request line. Reports are saved
+' under ErrorReports beside it.
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
@@ -61,6 +63,14 @@ Public Class WebServer
         Select Case target.AbsolutePath
             Case "/ErrorReports/ReportUploader.php"
                 Reply(stream, "200 OK", Encoding.UTF8.GetBytes(SaveReport(query, ParseForm(Encoding.UTF8.GetString(body)))))
+            Case "/download.php"
+                If query.ContainsKey("version") AndAlso query("version") = "SFRT" Then
+                    Reply(stream, "200 OK", File.ReadAllBytes(Path.Combine(folder, "version.txt")))
+                ElseIf query.ContainsKey("file") AndAlso query("file") = "SFRT" Then
+                    Reply(stream, "200 OK", File.ReadAllBytes(Path.Combine(folder, "Setup.exe")))
+                Else
+                    Reply(stream, "404 Not Found", Encoding.UTF8.GetBytes("Not found"))
+                End If
             Case Else
                 Reply(stream, "404 Not Found", Encoding.UTF8.GetBytes("Not found"))
         End Select
