@@ -769,7 +769,7 @@ Public Class BcdStore
             ' For enum-backed properties, a value already of the target type is returned as is. A
             ' Nothing value that should not be serialized becomes the marker text NULL_ENUM_VALUE.
             If Object.ReferenceEquals(baseType.BaseType, GetType(System.[Enum])) Then
-                If Object.ReferenceEquals(value.GetType, destinationType) Then
+                If (value IsNot Nothing) AndAlso Object.ReferenceEquals(value.GetType, destinationType) Then
                     Return value
                 End If
                 If ((value Is Nothing)  _
