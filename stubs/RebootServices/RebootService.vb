@@ -3,52 +3,22 @@
 ' boot entries in memory, starting from RebootServices.xml beside it, and only prints a reboot
 ' request. One command per connection: collect, set (then the settings' XML) and rbt.
 Imports System.IO
-Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
-Imports System.Threading
 Imports System.Xml.Linq
 
 Public Class RebootService
+    Inherits LoopbackServer
     Private state As XDocument
-    Private listener As TcpListener
 
     Public Sub New(ByVal dataFile As String)
+        MyBase.New(8091)
         state = XDocument.Load(dataFile)
         state.Root.Element("MachineName").Value = Environment.MachineName
     End Sub
 
-    Public Sub Start()
-        listener = New TcpListener(IPAddress.Loopback, 8091)
-        listener.Start()
-        Dim t As New Thread(AddressOf Serve)
-        t.IsBackground = True
-        t.Start()
-    End Sub
-
-    Public Sub [Stop]()
-        listener.Stop()
-    End Sub
-
-    Private Sub Serve()
-        Do
-            Dim client As TcpClient
-            Try
-                client = listener.AcceptTcpClient()
-            Catch ex As Exception
-                Exit Do
-            End Try
-            Using client
-                Try
-                    Handle(client.Client)
-                Catch ex As Exception
-                    Console.WriteLine("error: " & ex.Message)
-                End Try
-            End Using
-        Loop
-    End Sub
-
-    Private Sub Handle(ByVal s As Socket)
+    Protected Overrides Sub Handle(ByVal client As TcpClient)
+        Dim s As Socket = client.Client
         s.ReceiveTimeout = 5000
         Dim command As String = Encoding.UTF8.GetString(Receive(s, Nothing)).Trim()
         Console.WriteLine("command: " & command)

@@ -4,47 +4,21 @@
 ' come straight or through a proxy, with the whole address in its request line. Reports are saved
 ' under ErrorReports beside it.
 Imports System.IO
-Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
-Imports System.Threading
 
 Public Class WebServer
+    Inherits LoopbackServer
     Private Shared ReadOnly KnownPrograms() As String = {"RebootTo"}
     Private ReadOnly folder As String
-    Private listener As TcpListener
 
     Public Sub New(ByVal folder As String)
+        MyBase.New(8092)
         Me.folder = folder
     End Sub
 
-    Public Sub Start()
-        listener = New TcpListener(IPAddress.Loopback, 8092)
-        listener.Start()
-        Dim t As New Thread(AddressOf Serve)
-        t.IsBackground = True
-        t.Start()
-    End Sub
-
-    Private Sub Serve()
-        Do
-            Dim client As TcpClient
-            Try
-                client = listener.AcceptTcpClient()
-            Catch ex As Exception
-                Exit Do
-            End Try
-            Using client
-                Try
-                    Handle(client.GetStream)
-                Catch ex As Exception
-                    Console.WriteLine("error: " & ex.Message)
-                End Try
-            End Using
-        Loop
-    End Sub
-
-    Private Sub Handle(ByVal stream As NetworkStream)
+    Protected Overrides Sub Handle(ByVal client As TcpClient)
+        Dim stream As NetworkStream = client.GetStream
         Dim head() As String = ReadHead(stream).Split({vbCrLf}, StringSplitOptions.None)
         Dim request() As String = head(0).Split(" "c)
         Dim target As New Uri(New Uri("http://127.0.0.1:8092"), request(1))
@@ -60,20 +34,19 @@ Public Class WebServer
         End While
         Console.WriteLine(request(0) & " " & target.PathAndQuery)
         Dim query As Dictionary(Of String, String) = ParseForm(target.Query.TrimStart("?"c))
+        Dim answer() As Byte = Nothing
         Select Case target.AbsolutePath
             Case "/ErrorReports/ReportUploader.php"
-                Reply(stream, "200 OK", Encoding.UTF8.GetBytes(SaveReport(query, ParseForm(Encoding.UTF8.GetString(body)))))
+                answer = Encoding.UTF8.GetBytes(SaveReport(query, ParseForm(Encoding.UTF8.GetString(body))))
             Case "/download.php"
-                If query.ContainsKey("version") AndAlso query("version") = "SFRT" Then
-                    Reply(stream, "200 OK", File.ReadAllBytes(Path.Combine(folder, "version.txt")))
-                ElseIf query.ContainsKey("file") AndAlso query("file") = "SFRT" Then
-                    Reply(stream, "200 OK", File.ReadAllBytes(Path.Combine(folder, "Setup.exe")))
-                Else
-                    Reply(stream, "404 Not Found", Encoding.UTF8.GetBytes("Not found"))
-                End If
-            Case Else
-                Reply(stream, "404 Not Found", Encoding.UTF8.GetBytes("Not found"))
+                If query.Contains(New KeyValuePair(Of String, String)("version", "SFRT")) Then answer = File.ReadAllBytes(Path.Combine(folder, "version.txt"))
+                If query.Contains(New KeyValuePair(Of String, String)("file", "SFRT")) Then answer = File.ReadAllBytes(Path.Combine(folder, "Setup.exe"))
         End Select
+        If answer Is Nothing Then
+            Reply(stream, "404 Not Found", Encoding.UTF8.GetBytes("Not found"))
+        Else
+            Reply(stream, "200 OK", answer)
+        End If
     End Sub
 
     Private Function SaveReport(ByVal query As Dictionary(Of String, String), ByVal form As Dictionary(Of String, String)) As String
