@@ -1,3 +1,5 @@
+' The RebootServices stand-in program: the local reboot service (RebootService.vb) and the web
+' servers (WebServer.vb) that Reboot-To talks to, on 127.0.0.1.
 Imports System.IO
 Imports System.Threading
 
