@@ -11,6 +11,7 @@ Imports System.Threading
 Public Module Forms
     Private ReadOnly output As New StringWriter
     Private service As RebootServices.RebootService
+    Private web As RebootServices.WebServer
 
     Public Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Integer = 20) As Boolean
         Dim until As DateTime = DateTime.Now.AddSeconds(seconds)
@@ -93,8 +94,6 @@ Public Module Forms
         service = New RebootServices.RebootService(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, dataFile))
         service.Start()
     End Sub
-
-    Private web As RebootServices.WebServer
 
     ''' <summary>
     ''' Starts the web servers' stand-in on 8092 once for the test run; reports go beside the tests.

@@ -45,7 +45,7 @@ Public Class MenuTests
     Public Sub StartListsTheServicesEntriesThenTheVersionLabel()
         Assert.Equal({"Windows Boot Manager", "Windows", "Windows (Testing)", "-", "Reboot-To 2.0 Update 3"}, Systems.Select(Function(m) m.Text))
         Assert.False(Systems()(4).Enabled)
-        Assert.True(Log.Contains("command: collect"), "LOG[" & Log & "]")
+        Assert.Contains("command: collect", Log)
     End Sub
 
     <Fact>
@@ -73,7 +73,7 @@ Public Class MenuTests
     <Fact>
     Public Sub RebootNowSendsRbt()
         Item("Reboot Now").PerformClick()
-        Assert.True(WaitFor(Function() Log.Contains("command: rbt" & Environment.NewLine & "reboot requested into Windows {")), "LOG[" & Log & "]")
+        Assert.True(WaitFor(Function() Log.Contains("command: rbt" & Environment.NewLine & "reboot requested into Windows {")), Log)
     End Sub
 
     <Fact>
