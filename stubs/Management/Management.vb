@@ -8,7 +8,6 @@ Namespace System.Management
     Public Class ManagementPath
         Public Property ClassName As String = ""
         Public Property NamespacePath As String = ""
-        Friend Server As String = ""
         Friend KeyName As String
         Friend KeyValue As String
 
@@ -19,14 +18,13 @@ Namespace System.Management
         ''' Parses [\\server\]namespace:Class[.Key="value"], or a bare class name.
         ''' </summary>
         Public Sub New(ByVal path As String)
-            Dim m As Match = Regex.Match(path, "^(?:\\\\([^\\]+)\\)?(?:([^:]*):)?([^.=]*)(?:\.(\w+)=(?:""(.*)""|'(.*)'))?$")
+            Dim m As Match = Regex.Match(path, "^(?:\\\\[^\\]+\\)?(?:([^:]*):)?([^.=]*)(?:\.(\w+)=(?:""(.*)""|'(.*)'))?$")
             If Not m.Success Then Throw New ArgumentException("Invalid object path: " & path)
-            Server = m.Groups(1).Value
-            NamespacePath = m.Groups(2).Value
-            ClassName = m.Groups(3).Value
-            If m.Groups(4).Success Then
-                KeyName = m.Groups(4).Value
-                KeyValue = m.Groups(5).Value & m.Groups(6).Value
+            NamespacePath = m.Groups(1).Value
+            ClassName = m.Groups(2).Value
+            If m.Groups(3).Success Then
+                KeyName = m.Groups(3).Value
+                KeyValue = m.Groups(4).Value & m.Groups(5).Value
             End If
         End Sub
     End Class
