@@ -49,12 +49,15 @@ Public Class MenuTests
     End Sub
 
     <Fact>
-    Public Sub ChoosingAnEntrySetsItAndRebootsWhenRebootOnSelectionIsOn()
+    Public Sub ChoosingEntriesInTurnSetsEachAndRebootsWhenRebootOnSelectionIsOn()
         SetRegistryValue("On-Select", True)
-        Systems()(2).PerformClick()
-        Assert.True(Systems()(2).Checked)
-        Assert.False(Systems()(1).Checked)
-        Assert.True(WaitFor(Function() Log.Contains("reboot requested into Windows (Testing)")), Log)
+        For Each i As Integer In {2, 1}
+            Systems()(i).PerformClick()
+            Assert.Equal({i}, Enumerable.Range(0, 3).Where(Function(j) Systems()(j).Checked))
+            ' The service prints its default when it is asked to reboot.
+            Dim rebooted As String = "reboot requested into " & Systems()(i).Text & " " & Systems()(i).Tag & Environment.NewLine
+            Assert.True(WaitFor(Function() Log.EndsWith(rebooted)), Log)
+        Next
     End Sub
 
     <Fact>

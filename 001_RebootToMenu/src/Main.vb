@@ -175,12 +175,10 @@ Public Class Main
     End Sub
 
     Private Function SetDefaultBootOS(ByVal guid As String) As Boolean
-        ' Every entry whose GUID matches is flagged, then the whole list is sent. A True result
-        ' needs "complete" somewhere in the reply, in any case.
+        ' Every entry whose GUID matches is flagged and every other entry cleared, then the whole
+        ' list is sent. A True result needs "complete" somewhere in the reply, in any case.
         For Each os As OperatingSystem In LocalOperatingSystems.osList
-            If os.GUID = guid Then
-                os.defaultOS = True
-            End If
+            os.defaultOS = (os.GUID = guid)
         Next
         Dim resp As String = n.SendSettings(LocalOperatingSystems)
         If resp.ToLower.Contains("complete") Then

@@ -60,17 +60,14 @@ Public Class RebootService
     End Function
 
     ''' <summary>
-    ''' The client flags the chosen entry without clearing the old default, so the entry flagged
-    ''' now that is not the default yet becomes the one default.
+    ''' The known entry that the sent list flags becomes the one default.
     ''' </summary>
     Private Function Apply(ByVal sent As XDocument) As String
         Dim known As List(Of String) = Systems(state).Select(Function(x) CStr(x.Element("GUID"))).ToList
-        Dim defaults As List(Of String) = Flagged(state)
-        Dim chosen As List(Of String) = Flagged(sent).Where(Function(g) known.Contains(g)).ToList
-        If chosen.Count = 0 Then
+        Dim guid As String = Flagged(sent).FirstOrDefault(Function(g) known.Contains(g))
+        If guid Is Nothing Then
             Return "not applied: the list flags no boot entry that this service knows"
         End If
-        Dim guid As String = If(chosen.FirstOrDefault(Function(g) Not defaults.Contains(g)), chosen(0))
         For Each os As XElement In Systems(state)
             os.Element("defaultOS").Value = If(CStr(os.Element("GUID")) = guid, "true", "false")
         Next
