@@ -10,6 +10,7 @@ Public Class UpdaterTests
 
     Private ReadOnly versionFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "version.txt")
     Private ReadOnly setupFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Setup.exe")
+    Private Shared ReadOnly shippedVersion As Byte() = File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "version.txt"))
 
     Public Sub New()
         StartWeb()
@@ -17,7 +18,7 @@ Public Class UpdaterTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        File.WriteAllText(versionFile, "2.4")
+        File.WriteAllBytes(versionFile, shippedVersion)
         TakeQuitMessages()
     End Sub
 
