@@ -38,12 +38,18 @@ Public Class UpdaterTests
 
     <Fact>
     Public Sub SameOrUnreadableVersionFindsNoUpdate()
-        For Each version As String In {"2.3", "2.4 beta"}
-            File.WriteAllText(versionFile, version)
-            Using f As Reboot_To.Main = Start("Status: No update found.")
-                Assert.False(f.btnUpdate.Enabled)
-            End Using
-        Next
+        ' Also where the decimal separator is a comma: the server's version keeps its dot.
+        Globalization.CultureInfo.DefaultThreadCurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            For Each version As String In {"2.3", "2.4 beta"}
+                File.WriteAllText(versionFile, version)
+                Using f As Reboot_To.Main = Start("Status: No update found.")
+                    Assert.False(f.btnUpdate.Enabled)
+                End Using
+            Next
+        Finally
+            Globalization.CultureInfo.DefaultThreadCurrentCulture = Nothing
+        End Try
     End Sub
 
     <Fact>

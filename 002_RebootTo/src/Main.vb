@@ -76,7 +76,7 @@ Public Class Main
         Dim versionResult As String = UpdateChecker.CheckSoftwareVersions(except)
 
         If versionResult <> "error" Then
-            If Double.TryParse(versionResult, serverVersion) Then
+            If Double.TryParse(versionResult, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, serverVersion) Then
                 If UpdateChecker.IsNewer(version, serverVersion) Then
                     Main.serverVersion = versionResult
                     If Not String.IsNullOrEmpty(changesLog) Then
