@@ -76,24 +76,43 @@ Public Class UpdaterTests
         Assert.True(f.IsDisposed)
     End Sub
 
-    <Fact>
-    Public Sub UpdateDownloadsAndStartsTheSetupThenEnds()
-        Dim target As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N"), "SFRT-Setup.exe")
+    ''' <summary>
+    ''' Update in a process of its own (UpdaterRun), saving to a new folder; with downloadProxy, the
+    ''' download goes through that proxy. Returns what it printed, then its exit code.
+    ''' </summary>
+    Private Function RunUpdate(ByVal target As String, Optional ByVal downloadProxy As String = "") As String
         Directory.CreateDirectory(Path.GetDirectoryName(target))
-        Dim run As New ProcessStartInfo(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UpdaterRun.exe"), """" & target & """")
+        Dim run As New ProcessStartInfo(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UpdaterRun.exe"), """" & target & """ " & downloadProxy)
         run.UseShellExecute = False
         run.RedirectStandardOutput = True
         run.EnvironmentVariables("http_proxy") = "http://127.0.0.1:8092"
         Using p As Process = Process.Start(run)
-            Dim output As String = p.StandardOutput.ReadToEnd
-            Assert.True(p.WaitForExit(60000))
-            Dim size As Long = New FileInfo(setupFile).Length
-            Assert.Contains("suggested: SFRT-2.4-Setup.exe", output)
-            Assert.Contains("Status: Downloading: " & size & " out of " & size & " (100%)", output)
-            Assert.Contains("Setup stand-in started with: /SILENT /CLOSEAPPLICATIONS /NORESTARTAPPLICATIONS", output)
+            Dim output As Task(Of String) = p.StandardOutput.ReadToEndAsync
+            Dim ended As Boolean = p.WaitForExit(60000)
+            If Not ended Then p.Kill()
+            Assert.True(ended, output.Result)
+            Return output.Result & "exit code " & p.ExitCode
         End Using
+    End Function
+
+    <Fact>
+    Public Sub UpdateDownloadsAndStartsTheSetupThenEnds()
+        Dim target As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N"), "SFRT-Setup.exe")
+        Dim output As String = RunUpdate(target)
+        Dim size As Long = New FileInfo(setupFile).Length
+        Assert.Contains("suggested: SFRT-2.4-Setup.exe", output)
+        Assert.Contains("Status: Downloading: " & size & " out of " & size & " (100%)", output)
+        Assert.Contains("Setup stand-in started with: /SILENT /CLOSEAPPLICATIONS /NORESTARTAPPLICATIONS", output)
         Assert.Equal(File.ReadAllBytes(setupFile), File.ReadAllBytes(target))
         Assert.EndsWith(" /SILENT /CLOSEAPPLICATIONS /NORESTARTAPPLICATIONS" & Environment.NewLine, File.ReadAllText(Path.Combine(Path.GetDirectoryName(target), "Setup.log")))
+    End Sub
+
+    <Fact>
+    Public Sub FailedDownloadShowsTheErrorAndStartsNothing()
+        Dim output As String = RunUpdate(Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N"), "SFRT-Setup.exe"), "http://127.0.0.1:1")
+        Assert.Contains("Status: Error...", output)
+        Assert.DoesNotContain("Setup stand-in started", output)
+        Assert.EndsWith("exit code 0", output)
     End Sub
 
     <Fact>

@@ -108,6 +108,12 @@ Public Class Main
     End Sub
 
     Private Sub DownloadComplete(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
+        If e.Error IsNot Nothing Then
+            changesLog = e.Error.Message
+            gotChanges = False
+            Me.Invoke(New UpdateUIDelegate(AddressOf UpdateUI), True, True)
+            Return
+        End If
         Me.Invoke(New ExecuteUpdateDelegate(AddressOf ExecuteUpdate))
     End Sub
 
@@ -120,6 +126,10 @@ Public Class Main
         Try
             setup.Start()
         Catch ex As Exception
+            changesLog = ex.Message
+            gotChanges = False
+            UpdateUI(True, True)
+            Return
         End Try
         Dim current As Process = Process.GetCurrentProcess
         current.Kill()
@@ -137,6 +147,7 @@ Public Class Main
 
     Private Sub UpdateUI(ByVal enable As Boolean, ByVal problem As Boolean)
         btnUpdate.Enabled = enable
+        btnClose.Enabled = True
         If Not problem Then
             If enable Then
                 lblStatus.Text = "Status: Update available."

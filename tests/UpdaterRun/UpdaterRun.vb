@@ -1,6 +1,7 @@
 ' Test helper for UpdaterTests: runs the updater's window in a process of its own, as the updater
 ' ends its process once it has started the setup. It answers the save dialog with the path given
-' as its argument, and prints the suggested name and each status line with the progress bar.
+' as its argument, and prints the suggested name and each status line with the progress bar. A
+' second argument is a proxy for the download; an error then shown is answered with Close.
 Imports System.Reflection
 Imports System.Threading
 
@@ -10,11 +11,13 @@ Module UpdaterRun
         Dim find As Func(Of String, Control) = Function(name) f.Controls.Find(name, True)(0)
         Dim bar As ProgressBar = CType(find("ProgressBar1"), ProgressBar)
         AddHandler find("lblStatus").TextChanged, Sub(sender, e) Console.WriteLine(CType(sender, Control).Text & " (" & bar.Value & "%)")
+        AddHandler find("lblStatus").TextChanged, Sub(sender, e) If CType(sender, Control).Text = "Status: Error..." Then CType(find("btnClose"), Button).PerformClick()
         f.Show()
         While Not find("btnUpdate").Enabled
             Application.DoEvents()
             Thread.Sleep(20)
         End While
+        If args.Length > 1 Then Net.WebRequest.DefaultWebProxy = New Net.WebProxy(args(1))
         Dim timer As New Windows.Forms.Timer With {.Interval = 100}
         AddHandler timer.Tick, Sub()
                                    Dim dialog As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x IsNot f AndAlso x.Visible)
