@@ -100,6 +100,7 @@ Public Module Forms
     ''' </summary>
     Public Sub StartWeb()
         If web IsNot Nothing Then Return
+        Console.SetOut(TextWriter.Synchronized(output))
         web = New RebootServices.WebServer(AppDomain.CurrentDomain.BaseDirectory)
         web.Start()
     End Sub

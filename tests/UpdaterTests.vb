@@ -98,11 +98,14 @@ Public Class UpdaterTests
     <Fact>
     Public Sub UpdateDownloadsAndStartsTheSetupThenEnds()
         Dim target As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N"), "SFRT-Setup.exe")
+        Dim logged As Integer = Log.Length
         Dim output As String = RunUpdate(target)
         Dim size As Long = New FileInfo(setupFile).Length
         Assert.Contains("suggested: SFRT-2.4-Setup.exe", output)
         Assert.Contains("Status: Downloading: " & size & " out of " & size & " (100%)", output)
         Assert.Contains("Setup stand-in started with: /SILENT /CLOSEAPPLICATIONS /NORESTARTAPPLICATIONS", output)
+        ' The setup comes from the update server over TLS, through the proxy's tunnel.
+        Assert.Contains("CONNECT updates.example:443" & Environment.NewLine & "GET /download.php?file=SFRT", Log.Substring(logged))
         Assert.Equal(File.ReadAllBytes(setupFile), File.ReadAllBytes(target))
         Assert.EndsWith(" /SILENT /CLOSEAPPLICATIONS /NORESTARTAPPLICATIONS" & Environment.NewLine, File.ReadAllText(Path.Combine(Path.GetDirectoryName(target), "Setup.log")))
     End Sub

@@ -103,7 +103,7 @@ Public Class Main
         Using w As New System.Net.WebClient
             AddHandler w.DownloadProgressChanged, New System.Net.DownloadProgressChangedEventHandler(AddressOf ProgressChanged)
             AddHandler w.DownloadFileCompleted, New System.ComponentModel.AsyncCompletedEventHandler(AddressOf DownloadComplete)
-            w.DownloadFileAsync(New Uri("http://updates.example/download.php?file=SFRT"), localFile)
+            w.DownloadFileAsync(New Uri("https://updates.example/download.php?file=SFRT"), localFile)
         End Using
     End Sub
 

@@ -5,7 +5,7 @@ Public NotInheritable Class UpdateChecker
 
     Public Shared Function CheckSoftwareVersions(ByRef except As Exception) As String
         Dim versionNumber As String = ""
-        Dim versionUrl As String = "http://updates.example/download.php?version=SFRT"
+        Dim versionUrl As String = "https://updates.example/download.php?version=SFRT"
         Try
             Dim request As HttpWebRequest = HttpWebRequest.Create(versionUrl)
             Dim response As WebResponse = request.GetResponse()
@@ -20,7 +20,7 @@ Public NotInheritable Class UpdateChecker
     End Function
 
     Public Shared Function DownloadNewerVersion() As Byte()
-        Return DownloadBinaryData("http://updates.example/download.php?file=SFRT")
+        Return DownloadBinaryData("https://updates.example/download.php?file=SFRT")
     End Function
 
     Public Shared Function IsNewer(current As Double, server As Double) As Boolean

@@ -1,10 +1,13 @@
 ' Stand-in for the web servers that Reboot-To talks to, on 127.0.0.1:8092: the error report
 ' uploader (/ErrorReports/ReportUploader.php) and the update server (/download.php, which answers
 ' ?version=SFRT with version.txt and ?file=SFRT with the setup stand-in, Setup.exe). A request may
-' come straight or through a proxy, with the whole address in its request line. Reports are saved
-' under ErrorReports beside it.
+' come straight or through a proxy, with the whole address in its request line; one for https comes
+' through the proxy's tunnel (CONNECT), which is answered with TLS under updates.example.pfx.
+' Reports are saved under ErrorReports beside it.
 Imports System.IO
+Imports System.Net.Security
 Imports System.Net.Sockets
+Imports System.Security.Cryptography.X509Certificates
 Imports System.Text
 
 Public Class WebServer
@@ -18,9 +21,18 @@ Public Class WebServer
     End Sub
 
     Protected Overrides Sub Handle(ByVal client As TcpClient)
-        Dim stream As NetworkStream = client.GetStream
+        Dim stream As Stream = client.GetStream
         Dim head() As String = ReadHead(stream).Split({vbCrLf}, StringSplitOptions.None)
         Dim request() As String = head(0).Split(" "c)
+        If request(0) = "CONNECT" Then
+            Console.WriteLine(request(0) & " " & request(1))
+            Send(stream, "HTTP/1.1 200 Connection established" & vbCrLf & vbCrLf)
+            Dim tls As New SslStream(stream)
+            tls.AuthenticateAsServer(New X509Certificate2(Path.Combine(folder, "updates.example.pfx")))
+            stream = tls
+            head = ReadHead(stream).Split({vbCrLf}, StringSplitOptions.None)
+            request = head(0).Split(" "c)
+        End If
         Dim target As New Uri(New Uri("http://127.0.0.1:8092"), request(1))
         Dim length As Integer = 0
         For Each line As String In head
