@@ -39,10 +39,11 @@ Public NotInheritable Class UpdateChecker
 
     Public Shared Function DownloadBinaryData(URL As String) As Byte()
 
+        Dim HttpWResp As HttpWebResponse = Nothing
         Try
 
             ' Setup HTTP response and request for download
-            Dim HttpWResp As HttpWebResponse = CType(CType(HttpWebRequest.Create(URL), HttpWebRequest).GetResponse(), HttpWebResponse)
+            HttpWResp = CType(CType(HttpWebRequest.Create(URL), HttpWebRequest).GetResponse(), HttpWebResponse)
             Dim ResponseStream As Stream = HttpWResp.GetResponseStream()
             Dim buffer As Byte() = New Byte(4096) {}
 
@@ -67,6 +68,8 @@ Public NotInheritable Class UpdateChecker
             Return bArray
         Catch ex As Exception
 
+        Finally
+            If HttpWResp IsNot Nothing Then HttpWResp.Close()
         End Try
 
         ' There was a problem if we made it here...
