@@ -46,6 +46,8 @@ Public Class MenuTests
         Assert.Equal({"Windows Boot Manager", "Windows", "Windows (Testing)", "-", "Reboot-To 2.0 Update 3"}, Systems.Select(Function(m) m.Text))
         Assert.False(Systems()(4).Enabled)
         Assert.Contains("command: collect", Log)
+        ' The service's default entry shows checked.
+        Assert.Equal({1}, Enumerable.Range(0, 3).Where(Function(j) Systems()(j).Checked))
     End Sub
 
     <Fact>

@@ -145,7 +145,7 @@ Public Class Main
     Private Sub LoadOs(ByVal m As MenuItem)
         LocalOperatingSystems = n.GetOperatingSystems
         Dim tb As MenuItem
-        Dim curOs As String
+        Dim curOs As String = LocalOperatingSystems.osList.Find(Function(o) o.defaultOS)?.GUID
         For Each os As OperatingSystem In LocalOperatingSystems.osList
             ' An entry without a GUID or name becomes a separator, so the menu keeps the service's
             ' list order.
