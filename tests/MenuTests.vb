@@ -50,6 +50,47 @@ Public Class MenuTests
         Assert.Equal({1}, Enumerable.Range(0, 3).Where(Function(j) Systems()(j).Checked))
     End Sub
 
+    ''' <summary>
+    ''' Connections to the service on 8091 that the service has closed and this side has not.
+    ''' </summary>
+    Private Shared Function HalfClosed() As Integer
+        Return {"/proc/net/tcp", "/proc/net/tcp6"}.SelectMany(Function(f) File.ReadAllLines(f)).Count(Function(line) line.Contains(":1F9B 08 "))
+    End Function
+
+    <Fact>
+    Public Sub RepliesAreReadWholeAndEachConnectionIsClosed()
+        ' A reply to collect that comes in two parts.
+        StopService()
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 8091)
+        listener.Start()
+        Dim reply() As Byte = File.ReadAllBytes("RebootServices.xml")
+        Dim serve As Task = Task.Run(Sub()
+                                         Using c As Net.Sockets.TcpClient = listener.AcceptTcpClient
+                                             c.GetStream.Read(New Byte(99) {}, 0, 100)
+                                             c.GetStream.Write(reply, 0, 100)
+                                             Threading.Thread.Sleep(200)
+                                             c.GetStream.Write(reply, 100, reply.Length - 100)
+                                         End Using
+                                     End Sub)
+        Try
+            main.NotifyIcon.ContextMenu = main.LoadTrayMenu()
+        Finally
+            serve.Wait()
+            listener.Stop()
+        End Try
+        Assert.Equal({"Windows Boot Manager", "Windows", "Windows (Testing)"}, Systems.Take(3).Select(Function(m) m.Text))
+
+        ' The answer to set comes back as the service sent it, and no connection stays open.
+        StartService()
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
+        Dim open As Integer = HalfClosed()
+        Dim network As New Reboot_To_Menu.Network
+        Assert.Equal("set complete: the default boot entry is " & Systems()(1).Tag & Environment.NewLine, network.SendSettings(network.GetOperatingSystems))
+        main.NotifyIcon.ContextMenu = main.LoadTrayMenu()
+        Assert.False(WaitFor(Function() HalfClosed() > open, 1))
+    End Sub
+
     <Fact>
     Public Sub ChoosingEntriesInTurnSetsEachAndRebootsWhenRebootOnSelectionIsOn()
         SetRegistryValue("On-Select", True)

@@ -30,8 +30,15 @@ Public Class Network
         nc.Send(ToBytes("collect"))
         ' VB array bounds are inclusive, so a ReceiveBufferSize of 8192 gives 8193 bytes.
         Dim buffer(nc.ReceiveBufferSize) As Byte
-        nc.Receive(buffer)
-        Dim resp As String = BTS(buffer).Trim()
+        ' The reply may come in several parts: it is read until its root ends or the service closes.
+        Dim reply As New MemoryStream
+        Dim count As Integer
+        Do
+            count = nc.Receive(buffer)
+            reply.Write(buffer, 0, count)
+        Loop Until count = 0 OrElse BTS(reply.ToArray).Contains("</SFRebootTo>")
+        nc.Close()
+        Dim resp As String = BTS(reply.ToArray).Trim()
         Dim exp As GetOSystems = Expand(resp)
         Return exp
     End Function
@@ -52,10 +59,11 @@ Public Class Network
         If resp.ToLower.Contains("ok") Then
             nc.Send(ToBytes(compactXml))
             buffer = New Byte(nc.ReceiveBufferSize) {}
-            nc.Receive(buffer)
+            Dim count As Integer = nc.Receive(buffer)
             nc.Close()
-            Return BTS(buffer)
+            Return Encoding.UTF8.GetString(buffer, 0, count)
         End If
+        nc.Close()
         Return "ERROR"
     End Function
 
