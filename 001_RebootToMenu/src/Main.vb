@@ -138,6 +138,7 @@ Public Class Main
             Try
                 n.RebootSystem()
             Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
         End If
     End Sub
@@ -190,6 +191,7 @@ Public Class Main
         Try
             n.RebootSystem()
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
     End Sub
     ''' <summary>
