@@ -312,13 +312,13 @@ Public Class Main
             tsk.StartPosition = FormStartPosition.CenterScreen
             Dim key As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\System Functions\Reboot-To", RegistryKeyPermissionCheck.ReadWriteSubTree)
             ' Once "nc" is set by ticking the no-confirm box, later exits skip the dialog.
-            If key.GetValue("nc", False) = False Then
+            Dim noConfirm As Boolean = key.GetValue("nc", False)
+            key.Close()
+            If noConfirm = False Then
                 If tsk.ShowDialog(Me) = Windows.Forms.DialogResult.Cancel Then
                     Exit Sub
                 ElseIf tsk.chkNoConfirm.Checked Then
-                    ' Opened again: the dialog closed its own handle on this key, which under Mono
-                    ' also ends this one.
-                    Registry.CurrentUser.CreateSubKey("Software\System Functions\Reboot-To").SetValue("nc", True)
+                    My.Computer.Registry.SetValue(regkey, "nc", True)
                 End If
             End If
             tsk.Dispose()
