@@ -75,7 +75,7 @@ Public Class ErrorDialog
             Dim mod_ = DirectCast(mx, ProcessModule)
             report = report & mod_.ModuleName & vbCrLf & _
             mod_.FileVersionInfo.ToString & vbCrLf & _
-            mod_.EntryPointAddress.ToInt32 & vbCrLf & _
+            mod_.EntryPointAddress.ToInt64 & vbCrLf & _
             mod_.FileName & vbCrLf & _
             "--- --- --- === --- --- ---" & vbCrLf
             ' Each module adds 50 ms, so 100 loaded modules add about 5 seconds.
