@@ -3,7 +3,7 @@ Imports System.ServiceProcess
 Imports System.ServiceProcess.ServiceController
 Imports Microsoft.Win32
 Public Class Main
-    Dim n As New Network
+    Dim service As New Network
     Dim LocalOperatingSystems As Network.GetOSystems
     Friend WithEvents NotifyIcon As NotifyIcon
     ''' <summary>
@@ -12,15 +12,14 @@ Public Class Main
     Private Shared regkey As String = "HKEY_CURRENT_USER\SOFTWARE\System Functions\Reboot-To"
     Dim oldState As New List(Of MenuItem)
     Dim oldOSList As New List(Of MenuItem)
-    Dim tsk As New ClosingDialog
+    Dim exitDialog As New ClosingDialog
     Friend AppPath As String = Application.StartupPath
     Private Sub Main_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         Me.Icon = My.Resources.sf_logo
         NotifyIcon = New NotifyIcon
         NotifyIcon.Icon = My.Resources.sf_logo
         NotifyIcon.Text = "Reboot-To v." & My.Application.Info.Version.ToString
-        Dim mnu As ContextMenu = LoadTrayMenu()
-        NotifyIcon.ContextMenu = mnu
+        NotifyIcon.ContextMenu = LoadTrayMenu()
         NotifyIcon.Visible = True
     End Sub
 
@@ -47,9 +46,8 @@ Public Class Main
                 Next
             End If
         End If
-        Dim mnu As New ContextMenu
         'Build menu
-        mnu = LoadEN()
+        Dim mnu As ContextMenu = LoadEN()
         'Check for disabled items and disable in new menu
         For Each item As MenuItem In mnu.MenuItems
             ' Panels are matched by text and OS items by Tag, so an OS renamed by the service
@@ -136,7 +134,7 @@ Public Class Main
         ' reboot.
         If CBool(My.Computer.Registry.GetValue(regkey, "On-Select", False)) AndAlso Not mnu.Tag = "{9dea862c-5cdd-4e70-acc1-f32b344d4795}" Then
             Try
-                n.RebootSystem()
+                service.RebootSystem()
             Catch ex As Exception
                 MsgBox(ex.Message)
             End Try
@@ -144,7 +142,7 @@ Public Class Main
     End Sub
 
     Private Sub LoadOs(ByVal m As MenuItem)
-        LocalOperatingSystems = n.GetOperatingSystems
+        LocalOperatingSystems = service.GetOperatingSystems
         Dim tb As MenuItem
         Dim curOs As String = LocalOperatingSystems.osList.Find(Function(o) o.defaultOS)?.GUID
         For Each os As OperatingSystem In LocalOperatingSystems.osList
@@ -181,7 +179,7 @@ Public Class Main
         For Each os As OperatingSystem In LocalOperatingSystems.osList
             os.defaultOS = (os.GUID = guid)
         Next
-        Dim resp As String = n.SendSettings(LocalOperatingSystems)
+        Dim resp As String = service.SendSettings(LocalOperatingSystems)
         If resp.ToLower.Contains("complete") Then
             Return True
         End If
@@ -189,7 +187,7 @@ Public Class Main
     End Function
     Private Sub MenuRebootClick(ByVal sender As Object, ByVal e As EventArgs)
         Try
-            n.RebootSystem()
+            service.RebootSystem()
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
@@ -308,22 +306,22 @@ Public Class Main
     ''' </summary>
     Private Sub MenuExitClick(sender As Object, e As EventArgs)
         'Exit reboot to menu
-        If Not tsk.Visible Then
-            tsk.StartPosition = FormStartPosition.CenterScreen
+        If Not exitDialog.Visible Then
+            exitDialog.StartPosition = FormStartPosition.CenterScreen
             Dim key As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\System Functions\Reboot-To", RegistryKeyPermissionCheck.ReadWriteSubTree)
             ' Once "nc" is set by ticking the no-confirm box, later exits skip the dialog.
             Dim noConfirm As Boolean = key.GetValue("nc", False)
             key.Close()
             If noConfirm = False Then
-                If tsk.ShowDialog(Me) = Windows.Forms.DialogResult.Cancel Then
+                If exitDialog.ShowDialog(Me) = Windows.Forms.DialogResult.Cancel Then
                     Exit Sub
-                ElseIf tsk.chkNoConfirm.Checked Then
+                ElseIf exitDialog.chkNoConfirm.Checked Then
                     My.Computer.Registry.SetValue(regkey, "nc", True)
                 End If
             End If
-            tsk.Dispose()
+            exitDialog.Dispose()
         Else
-            tsk.BringToFront()
+            exitDialog.BringToFront()
             Exit Sub
         End If
         ' The icon is hidden before exiting so it does not linger in the tray.
