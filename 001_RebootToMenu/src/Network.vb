@@ -36,11 +36,10 @@ Public Class Network
         Do
             count = nc.Receive(buffer)
             reply.Write(buffer, 0, count)
-        Loop Until count = 0 OrElse BTS(reply.ToArray).Contains("</SFRebootTo>")
+        Loop Until count = 0 OrElse BytesToString(reply.ToArray).Contains("</SFRebootTo>")
         nc.Close()
-        Dim resp As String = BTS(reply.ToArray).Trim()
-        Dim exp As GetOSystems = Expand(resp)
-        Return exp
+        Dim resp As String = BytesToString(reply.ToArray).Trim()
+        Return FromXml(resp)
     End Function
 
     ''' <summary>
@@ -49,15 +48,15 @@ Public Class Network
     ''' "ok".
     ''' </summary>
     Public Function SendSettings(ByVal settings As GetOSystems) As String
-        Dim compactXml As String = Compact(settings)
+        Dim settingsXml As String = ToXml(settings)
         Dim nc As Socket = New Socket(SocketType.Stream, ProtocolType.Tcp)
         nc.Connect("localhost", 8091)
         nc.Send(ToBytes("set"))
         Dim buffer(nc.ReceiveBufferSize) As Byte
         nc.Receive(buffer)
-        Dim resp As String = BTS(buffer).Trim()
+        Dim resp As String = BytesToString(buffer).Trim()
         If resp.ToLower.Contains("ok") Then
-            nc.Send(ToBytes(compactXml))
+            nc.Send(ToBytes(settingsXml))
             buffer = New Byte(nc.ReceiveBufferSize) {}
             Dim count As Integer = nc.Receive(buffer)
             nc.Close()
@@ -78,10 +77,9 @@ Public Class Network
     End Function
 
     ''' <summary>
-    ''' Returns the XmlSerializer output as UTF-8 text. Nothing is compressed here.
+    ''' Returns the XmlSerializer output as UTF-8 text.
     ''' </summary>
-    Private Function Compact(ByVal oSystems As GetOSystems) As String
-        Dim compressed As String = String.Empty
+    Private Function ToXml(ByVal oSystems As GetOSystems) As String
         Dim stream As MemoryStream = New MemoryStream()
         Dim serialize As XmlSerializer = New XmlSerializer(oSystems.GetType())
         serialize.Serialize(stream, oSystems)
@@ -93,7 +91,7 @@ Public Class Network
     ''' <summary>
     ''' The text must be XML with root SFRebootTo, or Deserialize throws.
     ''' </summary>
-    Private Function Expand(ByVal xml As String) As GetOSystems
+    Private Function FromXml(ByVal xml As String) As GetOSystems
         Dim stream As MemoryStream = New MemoryStream()
         Dim resp() As Byte = Encoding.UTF8.GetBytes(xml)
         stream.Write(resp, 0, resp.Length)
@@ -106,7 +104,7 @@ Public Class Network
         Return Encoding.UTF8.GetBytes(input)
     End Function
 
-    Private Function BTS(ByVal input As Byte()) As String
+    Private Function BytesToString(ByVal input As Byte()) As String
         Return Encoding.UTF8.GetString(input)
     End Function
 
