@@ -30,16 +30,16 @@ Public Class Options
         chkOnSelect.Checked = check
         key.Close()
 
-        Dim keyX As RegistryKey = Registry.CurrentUser.CreateSubKey(startupKey, RegistryKeyPermissionCheck.ReadWriteSubTree)
+        Dim runKey As RegistryKey = Registry.CurrentUser.CreateSubKey(startupKey, RegistryKeyPermissionCheck.ReadWriteSubTree)
         ' Startup counts as on when the Run key holds any non-empty "Reboot-To" value.
-        check = Not String.IsNullOrEmpty(keyX.GetValue("Reboot-To", String.Empty))
+        check = Not String.IsNullOrEmpty(runKey.GetValue("Reboot-To", String.Empty))
         chkStartup.Checked = check
-        keyX.Close()
+        runKey.Close()
         loading = False
     End Sub
 
     Private Sub chkStartup_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkStartup.CheckedChanged
-        Dim runKey As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run", True)
+        Dim runKey As RegistryKey = Registry.CurrentUser.OpenSubKey(startupKey, True)
         If chkStartup.Checked Then
             ' The quotes keep the Run entry working when the path contains spaces.
             runKey.SetValue("Reboot-To", """" & Application.ExecutablePath & """")
