@@ -71,12 +71,11 @@ Public Class ErrorDialog
         report = report & vbCrLf & My.Computer.Info.OSFullName & ":" & My.Computer.Info.OSPlatform & ":" & My.Computer.Info.OSVersion & " : " & My.Application.Info.Version.ToString & vbCrLf &
         Application.StartupPath & vbCrLf & vbCrLf & "====== Loaded Images ======" & vbCrLf
         Dim proc = Process.GetCurrentProcess
-        For Each mx In proc.Modules
-            Dim mod_ = DirectCast(mx, ProcessModule)
-            report = report & mod_.ModuleName & vbCrLf & _
-            mod_.FileVersionInfo.ToString & vbCrLf & _
-            mod_.EntryPointAddress.ToInt64 & vbCrLf & _
-            mod_.FileName & vbCrLf & _
+        For Each loadedModule As ProcessModule In proc.Modules
+            report = report & loadedModule.ModuleName & vbCrLf & _
+            loadedModule.FileVersionInfo.ToString & vbCrLf & _
+            loadedModule.EntryPointAddress.ToInt64 & vbCrLf & _
+            loadedModule.FileName & vbCrLf & _
             "--- --- --- === --- --- ---" & vbCrLf
             ' Each module adds 50 ms, so 100 loaded modules add about 5 seconds.
             Thread.Sleep(50)
