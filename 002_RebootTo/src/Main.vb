@@ -92,7 +92,7 @@ Public Class Main
                 Me.Invoke(New UpdateUIDelegate(AddressOf UpdateUI), False, False)
             End If
         Else
-            changesLog = except.Message.ToString
+            changesLog = except.Message
             gotChanges = False
             Me.Invoke(New UpdateUIDelegate(AddressOf UpdateUI), False, True)
         End If
@@ -131,8 +131,7 @@ Public Class Main
             UpdateUI(True, True)
             Return
         End Try
-        Dim current As Process = Process.GetCurrentProcess
-        current.Kill()
+        Process.GetCurrentProcess.Kill()
     End Sub
 
     Private Sub ProgressChanged(ByVal sender As Object, ByVal e As System.Net.DownloadProgressChangedEventArgs)

@@ -36,8 +36,8 @@ Public NotInheritable Class SysMenuOptions
         If hMenu <> IntPtr.Zero Then
             Dim n As Integer = GetMenuItemCount(hMenu)
             If n > 0 Then
-                RemoveMenu(hMenu, CUInt(n - 1), (MenuFlags.MF_REMOVE Or MenuFlags.MF_BYPOSITION))
-                RemoveMenu(hMenu, CUInt(n - 2), (MenuFlags.MF_REMOVE Or MenuFlags.MF_BYPOSITION))
+                RemoveMenu(hMenu, n - 1, MenuFlags.MF_REMOVE Or MenuFlags.MF_BYPOSITION)
+                RemoveMenu(hMenu, n - 2, MenuFlags.MF_REMOVE Or MenuFlags.MF_BYPOSITION)
                 ' Implement the changes immediately
                 DrawMenuBar(frm.Handle)
             End If

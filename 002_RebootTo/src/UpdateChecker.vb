@@ -32,18 +32,13 @@ Public NotInheritable Class UpdateChecker
         Return False
     End Function
 
-    Private Shared Function InlineAssignHelper(Of T)(ByRef target As T, ByVal value As T) As T
-        target = value
-        Return value
-    End Function
-
     Public Shared Function DownloadBinaryData(URL As String) As Byte()
 
         Dim HttpWResp As HttpWebResponse = Nothing
         Try
 
             ' Setup HTTP response and request for download
-            HttpWResp = CType(CType(HttpWebRequest.Create(URL), HttpWebRequest).GetResponse(), HttpWebResponse)
+            HttpWResp = HttpWebRequest.Create(URL).GetResponse()
             Dim ResponseStream As Stream = HttpWResp.GetResponseStream()
             Dim buffer As Byte() = New Byte(4096) {}
 
